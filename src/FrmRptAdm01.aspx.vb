@@ -53,7 +53,7 @@ Partial Class FrmRptAdm01
         '管控模式 單位控制 1:資訊中心  2:其他單位
         strModFlag = Request.QueryString("mod")
 
-        strStDate = BaseFun.GetBasicDataStopDate(intDefYear, intDefMonth)
+        strStDate = BaseBiz.GetBasicDataStopDate(intDefYear, intDefMonth)
 
         Call GetInitData()
 

@@ -214,12 +214,12 @@ Partial Public Class FrmRptBgtMonth
         Dim dtB As DataTable
         ' 挑選前年度計畫代碼
         If strModFlag = "2" Then
-            dtB = MsDbFun.GetDbTable(codPlanCodeSQL.GetPreviousPlanCodeSQL(0, Nothing, Nothing,
+            dtB = MsDbFun.GetDbTable(FrmRptAdm01.GetLastPlanCodeSQL(0, Nothing, Nothing,
                                                             Nothing, Nothing, Nothing, 0,
                                                             Nothing, Nothing, Nothing, 2,
                                                             False, ":"), Nothing, Nothing, Nothing, -1)
         Else
-            dtB = MsDbFun.GetDbTable(codPlanCodeSQL.GetPreviousPlanCodeSQL(0, DDLBgtDep.SelectedValue, Nothing,
+            dtB = MsDbFun.GetDbTable(FrmRptAdm01.GetLastPlanCodeSQL(0, DDLBgtDep.SelectedValue, Nothing,
                                                             Nothing, Nothing, Nothing, 0,
                                                             Nothing, Nothing, Nothing, 2,
                                                             False, ":"), Nothing, Nothing, Nothing, -1)
@@ -244,12 +244,12 @@ Partial Public Class FrmRptBgtMonth
         Dim strOulCodeField As String = " Distinct A.oulOutlayCode as Code,A.oulOutlayCode +' '+'(以前年度)'+  A.oulOutlayName  As Name "
         ' 挑選用途代碼
         If strModFlag = "2" Then
-            dtB = MsDbFun.GetDbTable(codOutlayCodeSQL.GetPreviousOulCodeSQL(0, Nothing,
+            dtB = MsDbFun.GetDbTable(FrmRptAdm01.GetLastOulCodeSQL(0, Nothing,
                                                                  Nothing,
                                                           Nothing, Nothing, Nothing, 0, Nothing, strOulCodeField,
                                                           Nothing, 2, False, ":"), Nothing, Nothing, Nothing, -1)
         Else
-            dtB = MsDbFun.GetDbTable(codOutlayCodeSQL.GetPreviousOulCodeSQL(0, DDLBgtDep.SelectedValue,
+            dtB = MsDbFun.GetDbTable(FrmRptAdm01.GetLastOulCodeSQL(0, DDLBgtDep.SelectedValue,
                                                          Nothing,
                                                   Nothing, Nothing, Nothing, 0, Nothing, strOulCodeField,
                                                   Nothing, 2, False, ":"), Nothing, Nothing, Nothing, -1)
