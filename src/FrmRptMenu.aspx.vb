@@ -237,11 +237,11 @@ Partial Public Class FrmRptMenu
                         strFrameSrc = "../UI.ActReports.Web/FrmRptGen01.aspx?" & strRpt
                     Case "Gen02.xls" '"分批(期)付款表"
                         ' This report replaces the whole query string instead of appending to it.
-                        ' For example, default year 10, acmNo 5, acmNo1 0, acpPayNo 2 and word
-                        ' number A1 give "strMainCode=10:5:0:10:2:A1". The fourth slot carries
-                        ' intDefYear.
+                        ' For example, default year 10, acmNo 5, acmNo1 0, payment year 11, acpPayNo 2
+                        ' and word number A1 give "strMainCode=10:5:0:11:2:A1". The fourth slot carries
+                        ' the payment year, which FrmRptGen02 reads as such.
                         strRpt = "strMainCode=" & intDefYear & ":" & intAcmNo & ":" & intAcmNo1 & ":" &
-                            intDefYear & ":" & intAcpPayNo & ":" & Server.UrlEncode(strAcmWordNum)
+                            intAcpPayYear & ":" & intAcpPayNo & ":" & Server.UrlEncode(strAcmWordNum)
                         strFrameSrc = "../UI.ActReports.Web/FrmRptGen02.aspx?" & strRpt
                     Case "Gen03.xls" ' 支出科目分攤表
                         strRpt &= "&rptflag=" & RBRptList.Items(I).Value

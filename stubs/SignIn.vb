@@ -33,7 +33,8 @@ Namespace MainSystemStandIn
             session("Default_UnitNo") = req("UnitNo")
             session("Default_Year") = CInt(Val(If(req("Year"), (Date.Today.Year - 1911).ToString())))
             session("Default_Month") = CInt(Val(If(req("Month"), Date.Today.Month.ToString())))
-            context.Response.Redirect(If(strReturn.StartsWith("/"), strReturn, VirtualPathUtility.ToAbsolute("~/")))
+            If strReturn.StartsWith("/") Then context.Response.Redirect(strReturn)
+            context.Response.Write("Signed in as " & HttpUtility.HtmlEncode(req("UserName")) & ".")
         End Sub
     End Class
 End Namespace
