@@ -16,6 +16,7 @@ Public Class FrmRptGen21
         intAcpPayNo = CInt(Request.QueryString("AcpPayNo"))
         strAcmWordNum = Request.QueryString("AcmWordNum")
         strRptStyle = Val(Request.QueryString("rptstyle") & "")
+        DB.ActReports.DAT.CDC.PrintExcel(strRptFlag, intAcmYear, intAcmNo, intAcmNo1, -1, intAcpPayYear, intAcpPayNo, 0, Nothing, strAcmWordNum, -1, Nothing, Nothing, Nothing, 0, 0, 2, Nothing, Nothing, Nothing, "2", Nothing, "0")
     End Sub
 
 
