@@ -42,7 +42,8 @@ Public Class FrmRptGen01Menu
         strSql &= " Union "
         strSql &= " Select " & vbCrLf & " Distinct M.acmYear, M.acmWordNum, BD.dptName As BgtDepName, P.acpMoney, P.acpMemo, P.acpPayNo, P.acpPayYear, P.acmNo1, 1 As OrderFlag   "
         strSql &= " From  " & vbCrLf & "       actPayVisa PV  " & vbCrLf & "       Join actPay P On PV.acmYear=" & parAcmYear & " And " & " P.acmYear =PV.acmYear And P.acmNo=IsNull(PV.acmNoPrv, PV.acmNo) And P.acpPayYear=PV.acpPayYear And P.acpPayNo=PV.acpPayNo " & vbCrLf & "       Left Join ActMain M On M.acmYear=P.acmYear And M.acmNo=P.acmNo " & vbCrLf & "       Left Join codDepartName BD On BD.dptCode=IsNull(acmBgtUnitNo, acmWorkUnitNo) " & vbCrLf & " Where 1=1 " & " And ( M.acmWordNum='" & Replace(strAcmWordNum, "'", "''") & "' And P.acpPayNo=" & intAcpPayNo & " And P.acpPayYear =" & intAcpPayYear & ") " & vbCrLf
-        strSql &= " ) DS Order By OrderFlag Desc "
+        strOrderBy = If(parOrderTxt, "OrderFlag Desc")
+        strSql &= " ) DS Order By " & strOrderBy & " "
 
         Dim objDT As DataTable = GetDbTable(strSql)
         Return objDT
@@ -152,6 +153,7 @@ Public Class FrmRptGen01Menu
                 strSelectTxt = " And (1=0 " & strSelectTxt
             End If
             strSelectTxt = strSelectTxt & " ) " & vbCrLf
+            objDT = DB.ActReports.DAT.CDC.GetGen01DT(strSelectTxt)
             strOrderTxt = " GroupNo"
             strGroupCols = "2"
         ElseIf strRptFlag = "Gen03" Then
@@ -167,7 +169,10 @@ Public Class FrmRptGen01Menu
             End With
             If strTmpTxt <> "" Then
                 strTmpTxt = " And ( " & strTmpTxt & " ) " & vbCrLf
+            Else
+                strTmpTxt = " And (acmWordNum='" & Replace(strAcmWordNum, "'", "''") & "' And P.acpPayNo=" & intAcpPayNo & " And P.acpPayYear =" & intAcpPayYear & ") " & vbCrLf
             End If
+            objDT = DB.ActReports.DAT.CDC.GetGen03DT(strTmpTxt)
             strOrderTxt = " GroupNo"
             strGroupCols = "2"
         End If

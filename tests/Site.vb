@@ -97,7 +97,7 @@ Public Class Site
         Dim tbl As String = Regex.Match(Html, "<table\b[^>]*" & If(id Is Nothing, "", "id=""" & id & """[^>]*") & ">(.*?)</table>", RegexOptions.Singleline).Groups(1).Value
         Return (From tr As Match In Regex.Matches(tbl, "<tr\b[^>]*>(.*?)</tr>", RegexOptions.Singleline)
                 Select (From td As Match In Regex.Matches(tr.Groups(1).Value, "<t[dh]\b[^>]*>(.*?)</t[dh]>", RegexOptions.Singleline)
-                        Select WebUtility.HtmlDecode(Regex.Replace(td.Groups(1).Value, "<br\s*/?>", vbLf).Replace("&nbsp;", " ")).Trim()).ToArray()).ToList()
+                        Select WebUtility.HtmlDecode(Regex.Replace(Regex.Replace(td.Groups(1).Value, "<br\s*/?>", vbLf), "<[^>]+>", "")).Trim()).ToArray()).ToList()
     End Function
 
     ''' <summary>The rows of the workbook's first sheet as texts (the title row first).</summary>
