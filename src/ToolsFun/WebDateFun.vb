@@ -2,11 +2,15 @@ Namespace Global.ToolsFun
     ''' <summary>Dates as the users write them: ROC years (AD - 1911), "115/12/31" or "2026/12/31".</summary>
     Public Class WebDateFun
 
-        ''' <summary>The ROC year of the date (of today when there is none), plus parAddYear.</summary>
+        ''' <summary>
+        ''' The ROC year of the date plus parAddYear; without a date, the signed-in user's working year
+        ''' (this year when there is none).
+        ''' </summary>
         Public Shared Function GetWorkCYear(ByVal parDate As String, Optional ByVal parAddYear As Integer = 0) As Integer
             Dim strDate As String = StrToDate(parDate, 1)
-            Dim dtmDate As Date = If(strDate Is Nothing, Date.Today, CDate(strDate))
-            Return dtmDate.Year - 1911 + parAddYear
+            If strDate IsNot Nothing Then Return CDate(strDate).Year - 1911 + parAddYear
+            Dim intYear As Integer = Val(HttpContext.Current?.Session?("Default_Year") & "")
+            Return If(intYear > 0, intYear, Date.Today.Year - 1911) + parAddYear
         End Function
 
         ''' <summary>
