@@ -43,9 +43,9 @@ Public Class Site
     End Function
 
     Private Function Take(resp As HttpResponseMessage) As Site
-        Assert.True(resp.IsSuccessStatusCode, $"{resp.StatusCode} from {resp.RequestMessage.RequestUri}")
         Body = resp.Content.ReadAsByteArrayAsync().Result
         Html = Text.Encoding.UTF8.GetString(Body)
+        Assert.True(resp.IsSuccessStatusCode, $"{resp.StatusCode} from {resp.RequestMessage.RequestUri}: {Regex.Match(Html, "Exception\s*</h\d>\s*<p>.*?</p>", RegexOptions.Singleline).Value}")
         Address = resp.RequestMessage.RequestUri
         FileName = resp.Content.Headers.ContentDisposition?.FileName
         Return Me
@@ -80,7 +80,7 @@ Public Class Site
     Public Function Options(id As String) As List(Of (Value As String, Text As String, Selected As Boolean))
         Dim items As New List(Of (Value As String, Text As String, Selected As Boolean))
         Dim sel As Match = Regex.Match(Html, "<select\b[^>]*id=""" & id & """[^>]*>(.*?)</select>", RegexOptions.Singleline)
-        Dim pattern As String = If(sel.Success, "(<option\b[^>]*>)([^<]*)</option>", "(<input\b[^>]*name=""" & id & """[^>]*>)\s*<label[^>]*>([^<]*)</label>")
+        Dim pattern As String = If(sel.Success, "(<option\b[^>]*>)([^<]*)</option>", "(<input\b[^>]*name=""" & id & "(?:\$\d+)?""[^>]*>)\s*<label[^>]*>([^<]*)</label>")
         For Each m As Match In Regex.Matches(If(sel.Success, sel.Groups(1).Value, Html), pattern)
             items.Add((Attrs(m.Groups(1).Value)("value"), WebUtility.HtmlDecode(m.Groups(2).Value), m.Groups(1).Value.Contains("selected") OrElse m.Groups(1).Value.Contains("checked")))
         Next
