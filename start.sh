@@ -55,7 +55,7 @@ http {
   }
 }
 CONF
-MONO_IOMAP=all nohup fastcgi-mono-server4 /applications=/UI.ActReports.Web:"$top/src/" /socket=tcp:127.0.0.1:9000 >"$run/mono.log" 2>&1 &
+nohup fastcgi-mono-server4 /applications=/UI.ActReports.Web:"$top/src/" /socket=tcp:127.0.0.1:9000 >"$run/mono.log" 2>&1 &
 echo $! > "$run/mono.pid"
 nginx -c "$run/nginx.conf"
 for i in $(seq 60); do

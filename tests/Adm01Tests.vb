@@ -8,15 +8,9 @@ Public Class Adm01Tests
     ''' on this year's P01, and W105-2 of budget unit C01 on last year's P02/O2.</summary>
     Public Sub New()
         Clear(Y)
-        Exec("Delete From sysMenu Where mnuNo In ('T30A', 'T30B')")
-        Insert("sysMenu", "mnuNo, mnuMode", "T30A", "mod=2")
-        Insert("sysMenu", "mnuNo, mnuMode", "T30B", "mod=1")
-        Exec("Delete From codPlanCode Where codCodeVer In (@p0, @p1)", Y, Y - 1)
-        Exec("Delete From codOutlayCode Where codCodeVer In (@p0, @p1)", Y, Y - 1)
-        Insert("codPlanCode", "codCodeVer, plnPlanCode, plnPlanName, plnLevel", Y, "P01", "本年計畫", 1)
-        Insert("codPlanCode", "codCodeVer, plnPlanCode, plnPlanName, plnLevel", Y - 1, "P02", "舊計畫", 1)
-        Insert("codOutlayCode", "codCodeVer, oulOutlayCode, oulOutlayName, oulLevel", Y, "O1", "本年用途", 1)
-        Insert("codOutlayCode", "codCodeVer, oulOutlayCode, oulOutlayName, oulLevel", Y - 1, "O2", "舊用途", 1)
+        Menu("T30A", "mod=2")
+        Menu("T30B", "mod=1")
+        PlanCodes(Y)
         Insert("bgtBudget", "bgtYear, bgtNo, bgtOutlayYear, bgtPlanCode, bgtOutlayCode, bgtDepCode, bgtMoney", Y, 1, Y, "P01", "O1", "B01", 1000)
         Dim cols As String = "acmYear, acmNo, acmWordNum, acmBgtUnitNo, acmWorkUnitNo, acmBgtKind, acmUserNo, acmFinalStatus"
         Insert("actMain", cols, Y, 1, "W105-1", "B01", "B01", "0", "U1", "0")

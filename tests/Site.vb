@@ -128,6 +128,22 @@ Public Module Db
         Exec($"Insert Into {table} ({columns}) Values ({String.Join(",", values.Select(Function(v, i) "@p" & i))})", values)
     End Sub
 
+    ''' <summary>A menu row of that mode.</summary>
+    Public Sub Menu(id As String, mode As String)
+        Exec("Delete From sysMenu Where mnuNo=@p0", id)
+        Insert("sysMenu", "mnuNo, mnuMode", id, mode)
+    End Sub
+
+    ''' <summary>Plan P01 and outlay O1 of the year, plan P02 and outlay O2 of the year before.</summary>
+    Public Sub PlanCodes(year As Integer)
+        Exec("Delete From codPlanCode Where codCodeVer In (@p0, @p1)", year, year - 1)
+        Exec("Delete From codOutlayCode Where codCodeVer In (@p0, @p1)", year, year - 1)
+        Insert("codPlanCode", "codCodeVer, plnPlanCode, plnPlanName, plnLevel", year, "P01", "本年計畫", 1)
+        Insert("codPlanCode", "codCodeVer, plnPlanCode, plnPlanName, plnLevel", year - 1, "P02", "舊計畫", 1)
+        Insert("codOutlayCode", "codCodeVer, oulOutlayCode, oulOutlayName, oulLevel", year, "O1", "本年用途", 1)
+        Insert("codOutlayCode", "codCodeVer, oulOutlayCode, oulOutlayName, oulLevel", year - 1, "O2", "舊用途", 1)
+    End Sub
+
     ''' <summary>Removes the vouchers, payments and budgets of a year that tests own.</summary>
     Public Sub Clear(year As Integer)
         For Each t In {"actMain", "actMain1", "actMainDoc", "actMainTrl", "actVisa", "actDtlProd", "actPay", "actPayVisa", "actPay1", "actPayVisa1", "actPayDtlProd", "actPayDtlExtraTrl"}
