@@ -14,6 +14,8 @@ Namespace Global.DB.ActReports.DAT
             " Where 1=1 "
         ' One group (GroupNo) a payment.
         Private Const PayGroupCols As String = "Dense_Rank() Over (Order By M.acmWordNum, P.acpPayYear, P.acpPayNo) As GroupNo, M.acmWordNum As 字號, P.acpPayNo As 付款編號"
+        ' The one payment of the voucher that the keys name.
+        Private Const PayKeys As String = " And P.acmYear=@acmYear And P.acmNo=@acmNo And P.acpPayYear=@acpPayYear And P.acpPayNo=@acpPayNo"
         Private Const ProdCols As String = "M.acmWordNum As 字號, PD.prdSerNo As 項次, PD.prdName As 品名, PD.prdSpec As 規格, PD.prdUnit As 單位, PD.prdQty As 數量, PD.prdPrice As 單價, PD.prdMoney As 金額, M.acmEtcPayment"
 
         Private Shared Function GetPayVisaDT(ByVal parSelect As String, ByVal parVisaStage As String, ByVal parFilter As String, ByVal parGroupOrder As String, ByVal parParams() As SqlParameter) As DataTable
@@ -46,7 +48,7 @@ Namespace Global.DB.ActReports.DAT
             Dim strRptName As String = Split(parRptFlag & "", ".")(0)
             Dim params() As SqlParameter = {New SqlParameter("@acmYear", parAcmYear), New SqlParameter("@acmNo", parAcmNo), New SqlParameter("@acmNo1", parAcmNo1),
                                             New SqlParameter("@acpPayYear", parAcpPayYear), New SqlParameter("@acpPayNo", parAcpPayNo), New SqlParameter("@acpPayNo1", parAcpPayNo1)}
-            Dim strPay As String = " And P.acmYear=@acmYear And P.acmNo=@acmNo And P.acpPayYear=@acpPayYear And P.acpPayNo=@acpPayNo" & If(parVisaStage = "P1", " And P.acpPayNo1=@acpPayNo1", "")
+            Dim strPay As String = PayKeys & If(parVisaStage = "P1", " And P.acpPayNo1=@acpPayNo1", "")
             Dim dt As DataTable
             Select Case LCase(strRptName)
                 Case "gen01"
@@ -85,7 +87,7 @@ Namespace Global.DB.ActReports.DAT
         ''' <summary>預付款申請單: the lines of the voucher's (advance) payment; a payment year of 0 is the voucher's year.</summary>
         Public Shared Function GetGen06DT(ByVal parAcmYear As Integer, ByVal parAcmNo As Integer, ByVal parAcmWordNum As String, ByVal parAcpPayYear As Integer, ByVal parAcpPayNo As Integer, ByVal parFilter As String, ByVal parOrder As String, ByVal parVer As String) As DataTable
             If parAcpPayYear = 0 Then parAcpPayYear = parAcmYear
-            Return GetGen01DT(" And P.acmYear=@acmYear And P.acmNo=@acmNo And P.acpPayYear=@acpPayYear And P.acpPayNo=@acpPayNo",
+            Return GetGen01DT(PayKeys,
                               {New SqlParameter("@acmYear", parAcmYear), New SqlParameter("@acmNo", parAcmNo), New SqlParameter("@acpPayYear", parAcpPayYear), New SqlParameter("@acpPayNo", parAcpPayNo)})
         End Function
 
