@@ -153,7 +153,7 @@ Partial Class FrmRptAdm01
         Else
             strBDate = CInt(intDefYear + 1911) & "/12/31"
         End If
-        aryOul = Server.HtmlEncode(DDLOul.SelectedValue).Split(":")
+        aryOul = Server.HtmlEncode(DDLPlan.SelectedValue).Split(":")
 
         If UBound(aryOul) = 1 Then
             strV = Val(aryOul(0))

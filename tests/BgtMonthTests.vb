@@ -70,14 +70,16 @@ Public Class BgtMonthTests
 
     <Fact>
     Public Sub PlanChoiceRefillsTheOutlays()
+        Insert("bgtBudget", "bgtYear, bgtNo, bgtOutlayYear, bgtPlanCode, bgtOutlayCode, bgtDepCode", Y, 3, Y - 1, "P02", "O2", "B01")
         Dim s As Site = Page()
         Assert.Equal({"", "A", "B", $"{Y}:P01", $"{Y - 1}:P02"}, s.Options("DDLPlan").Select(Function(o) o.Value))
+        Assert.Equal($"|{Y}:O1|O2", String.Join("|", s.Options("DDLOul").Select(Function(o) o.Value)))
         For Each c In {($"{Y}:P01", $"|{Y}:O1"), ("B", "|O2"), ($"{Y - 1}:P02", "|O2")}
             s.Post(target:="DDLPlan", fields:=New Dictionary(Of String, String) From {{"DDLPlan", c.Item1}})
             Assert.Equal(c.Item2, String.Join("|", s.Options("DDLOul").Select(Function(o) o.Value)))
         Next
         s.Post(target:="DDLPlan", fields:=New Dictionary(Of String, String) From {{"DDLPlan", "A"}})
-        Assert.Contains($"{Y}:O1", s.Options("DDLOul").Select(Function(o) o.Value))
+        Assert.Equal($"|{Y}:O1", String.Join("|", s.Options("DDLOul").Select(Function(o) o.Value)))
     End Sub
 
     <Fact>

@@ -20,7 +20,7 @@ Namespace Global.DB.BaseSql.DAT
 
         ''' <summary>
         ''' The outlays, with the caller's select list over A (codOutlayCode), budgeted in code version
-        ''' parCodeVer (any when 0), for the unit parDepCode and under the plan parPlanCode when given,
+        ''' parCodeVer (when 0, the ROC year of parDateStr), for the unit parDepCode and under the plan parPlanCode when given,
         ''' in force on parDateStr.
         ''' </summary>
         Public Shared Function GetDepPlanOutlayDT(ByVal parSelect As String, Optional ByVal parCodeVer As Integer = 0, Optional ByVal parDepCode As String = Nothing, Optional ByVal parPlanCode As String = Nothing, Optional ByVal parTeamKind As String = Nothing, Optional ByVal parDateStr As String = Nothing, Optional ByVal parLevelStr As String = Nothing, Optional ByVal parJoinCodeFlag As String = ":", Optional ByVal parDistinctFlag As Boolean = True, Optional ByVal parCode As String = Nothing, Optional ByVal parFilter As String = Nothing, Optional ByVal parOrder As String = Nothing) As DataTable
@@ -28,6 +28,7 @@ Namespace Global.DB.BaseSql.DAT
             If parDepCode <> Nothing Then strSql &= " And IsNull(B.bgtDepCode,B.bgtWorkUnitNo)=@DepCode"
             If parPlanCode <> Nothing Then strSql &= " And B.bgtPlanCode Like @PlanCode+'%'"
             strSql &= ")"
+            If parCodeVer = 0 Then parCodeVer = WebDateFun.GetWorkCYear(parDateStr)
             If parCodeVer > 0 Then strSql &= " And A.codCodeVer=@CodeVer"
             If parDateStr <> Nothing Then strSql &= " And (A.oulCreateDate Is Null Or A.oulCreateDate<=@Date) And (IsNull(A.oulStopFlag,'')<>'Y' Or A.oulStopDate>@Date)"
             Return MsDbFun.GetDbTable(strSql & " Order By 1", {New SqlParameter("@DepCode", parDepCode & ""), New SqlParameter("@PlanCode", parPlanCode & ""),
