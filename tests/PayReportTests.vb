@@ -4,8 +4,8 @@ Imports Xunit
 Public Class PayReportTests
     Private Const Y As Integer = 102
 
-    ''' <summary>Voucher W102-1 with payment Y/1 (lines P01/O1 100 and 50 of its unit B01, P02/O1 200 of unit C01) and its part 1;
-    ''' voucher W102-2 under the same top word number with its own payment line.</summary>
+    ''' <summary>Voucher W102-1 with payment Y/1 (lines P01/O1 100 and 50 of its unit B01, P02/O1 200 of unit C01) and its part 1,
+    ''' and payment Y/2 (P04); voucher W102-2 under the same top word number with its own payment line.</summary>
     Public Sub New()
         Clear(Y)
         Insert("actMain", "acmYear, acmNo, acmWordNum, acmKidNum, acmBgtUnitNo, acmWorkUnitNo", Y, 1, "W102-1", "Other", "B01", "B01")
@@ -13,19 +13,21 @@ Public Class PayReportTests
         Insert("actMainDoc", "acmYear, acmNo, acmNo1, docNo, docSubject, docContent", Y, 1, 0, "D102", "採購案", "請核示")
         Insert("actPay", "acmYear, acmNo, acmNo1, acpPayYear, acpPayNo", Y, 1, 0, Y, 1)
         Insert("actPay", "acmYear, acmNo, acmNo1, acpPayYear, acpPayNo", Y, 2, 0, Y, 1)
+        Insert("actPay", "acmYear, acmNo, acmNo1, acpPayYear, acpPayNo", Y, 1, 0, Y, 2)
         Insert("actPay1", "acmYear, acmNo, acpPayYear, acpPayNo, acpPayNo1", Y, 1, Y, 1, 1)
         Dim cols As String = "acmYear, acmNo, acpPayYear, acpPayNo, acvSerNo, acvPlanCode, acvOutlayCode, acvBgtUnitNo, acvMoney"
         Insert("actPayVisa", cols, Y, 1, Y, 1, 1, "P01", "O1", DBNull.Value, 100)
         Insert("actPayVisa", cols, Y, 1, Y, 1, 2, "P01", "O1", DBNull.Value, 50)
         Insert("actPayVisa", cols, Y, 1, Y, 1, 3, "P02", "O1", "C01", 200)
         Insert("actPayVisa", cols, Y, 2, Y, 1, 1, "P03", "O1", DBNull.Value, 30)
+        Insert("actPayVisa", cols, Y, 1, Y, 2, 1, "P04", "O1", DBNull.Value, 40)
         Insert("actPayVisa1", "acmYear, acmNo, acpPayYear, acpPayNo, acpPayNo1, acvSerNo, acvPlanCode, acvMoney", Y, 1, Y, 1, 1, 1, "P09", 70)
     End Sub
 
     ''' <summary>The report page as the menu's frame opens it.</summary>
-    Private Shared Function Report(page As String, Optional style As Integer = 0, Optional stage As String = "P", Optional addVisa As String = "0", Optional payNo As Integer = 1) As Site
-        Return New Site("B01", Y).Open($"{page}.aspx?acmYear={Y}&acmNo=1&acmno1=0&acppayyear={Y}&acppayno={payNo}&acppayno1=1&page1qty=0&page2qty=0" &
-                                       $"&acmwordnum=W102-1&rptstyle={style}&printaddvisa={addVisa}&rptflag={page.Substring(6)}.xls&VisaStage={stage}")
+    Private Shared Function Report(page As String, Optional style As Integer = 0, Optional stage As String = "P", Optional addVisa As String = "0", Optional payNo As Integer = 1, Optional acmNo As Integer = 1) As Site
+        Return New Site("B01", Y).Open($"{page}.aspx?acmYear={Y}&acmNo={acmNo}&acmno1=0&acppayyear={Y}&acppayno={payNo}&acppayno1=1&page1qty=0&page2qty=0" &
+                                       $"&acmwordnum=W102-{acmNo}&rptstyle={style}&printaddvisa={addVisa}&rptflag={page.Substring(6)}.xls&VisaStage={stage}")
     End Function
 
     <Fact>
@@ -41,9 +43,10 @@ Public Class PayReportTests
     <Theory>
     <InlineData("P", "1", "P01|P01|P02")>
     <InlineData("P", "0", "P01|P01|P02|P03")>
+    <InlineData("P", "0", "P01|P01|P02|P04|P03", 2)>
     <InlineData("P1", "1", "P09")>
-    Public Sub Gen01TakesItsLinesFromTheStageAndAddsVouchersUnderTheTopWordNumber(stage As String, addVisa As String, plans As String)
-        Dim rows = Report("FrmRptGen01", stage:=stage, addVisa:=addVisa).Table()
+    Public Sub Gen01TakesItsLinesFromTheStageAndAddsVouchersUnderTheTopWordNumber(stage As String, addVisa As String, plans As String, Optional acmNo As Integer = 1)
+        Dim rows = Report("FrmRptGen01", stage:=stage, addVisa:=addVisa, acmNo:=acmNo).Table()
         Assert.Equal(plans, String.Join("|", rows.Skip(1).Select(Function(r) r(3))))
     End Sub
 

@@ -38,7 +38,7 @@ Namespace Global.DB.ActReports.DAT
         ''' Writes the payment report parRptFlag (Gen01, Gen03, Gen031, Gen21) for the voucher and payment,
         ''' as a workbook when the page was asked with rptstyle 1 or 2, else as a page. At stage P1 the
         ''' lines come from actPay1/actPayVisa1. Gen01 with parPrintAddVisaFlag "0" adds the payments of
-        ''' the vouchers under the same top word number in that payment year.
+        ''' the other vouchers under the same top word number (the top voucher among them) in that payment year.
         ''' The other arguments are the callers' fixed settings; these reports do not read them.
         ''' </summary>
         Public Shared Sub PrintExcel(ByVal parRptFlag As String, ByVal parAcmYear As Integer, ByVal parAcmNo As Integer, ByVal parAcmNo1 As Integer, ByVal parAcmNo2 As Integer,
@@ -54,7 +54,7 @@ Namespace Global.DB.ActReports.DAT
                 Case "gen01"
                     If parPrintAddVisaFlag <> "1" Then
                         strPay = " And (1=0 Or (1=1" & strPay & ") Or (P.acmYear=@acmYear And P.acpPayYear=@acpPayYear And P.acmNo In (Select C.acmNo From actMain C Join actMain T On T.acmYear=C.acmYear" &
-                                 " Where T.acmYear=@acmYear And T.acmNo=@acmNo And IsNull(C.acmTopWordNum, C.acmSourWordNum)=IsNull(IsNull(T.acmTopWordNum, T.acmSourWordNum), T.acmWordNum))))"
+                                 " Where T.acmYear=@acmYear And T.acmNo=@acmNo And C.acmNo<>T.acmNo And IsNull(IsNull(C.acmTopWordNum, C.acmSourWordNum), C.acmWordNum)=IsNull(IsNull(T.acmTopWordNum, T.acmSourWordNum), T.acmWordNum))))"
                     End If
                     dt = GetGen01DT(strPay, params, parVisaStage)
                 Case "gen03"
