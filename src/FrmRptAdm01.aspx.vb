@@ -114,7 +114,7 @@ Partial Class FrmRptAdm01
                 strSubSQL = " And V.acvPlanCode Like '" & Server.HtmlEncode(DDLPlan.SelectedValue) & "%'"
             End If
         End If
-        dtb = ReportAdminDT.GetActStatusDT(intDefYear, 0, -1, , , Server.HtmlEncode(TBAcmWordNum.Text), Server.HtmlEncode(DDLAccKind.SelectedValue), Server.HtmlEncode(DDLBgtSource.SelectedValue), Server.HtmlEncode(DDLBgtDep.SelectedValue), Server.HtmlEncode(DDLWorkDep.SelectedValue), , , Server.HtmlEncode(DDLOul.SelectedValue), Server.HtmlEncode(DDLPayKind.SelectedValue), Server.HtmlEncode(TBStaff.Text), Server.HtmlEncode(DDLFinalStatus.SelectedValue), , , , , strSubSQL)
+        dtb = ReportAdminDT.GetActStatusDT(intDefYear, 0, -1, , , TBAcmWordNum.Text, DDLAccKind.SelectedValue, DDLBgtSource.SelectedValue, DDLBgtDep.SelectedValue, DDLWorkDep.SelectedValue, , , DDLOul.SelectedValue, DDLPayKind.SelectedValue, TBStaff.Text, DDLFinalStatus.SelectedValue, , , , , strSubSQL)
 
         Return dtb
     End Function
@@ -194,7 +194,7 @@ Partial Class FrmRptAdm01
 
         Dim dtb As DataTable, strSelect As String
         Dim i As Integer
-        strSelect = " A.oulOutlayCode as Code,A.oulOutlayCode +' '+'(以前年度)'+  A.oulOutlayName  As Name "
+        strSelect = " Distinct A.oulOutlayCode as Code,A.oulOutlayCode +' '+'(以前年度)'+  A.oulOutlayName  As Name "
         If strModFlag = "2" Then '其他單位
             dtb = MsDbFun.GetDbTable(GetLastOulCodeSQL(, , , , , , , , strSelect, , 2))
         Else

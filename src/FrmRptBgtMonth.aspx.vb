@@ -58,7 +58,7 @@ Partial Public Class FrmRptBgtMonth
                 WebDDListFun.SetItems(DDLTeamName, BasicDataDT.GetTeamDT(Nothing, Nothing, Nothing, Nothing, Nothing, Nothing), "......", Nothing, False, False)
                 WebDDListFun.SetItems(DDLBgtDep, BasicDataDT.GetDepDT(Nothing, Nothing, Nothing, strBgtMonthDateStop, 0, False, Nothing, Nothing), "......", Nothing, False, True)
             Else
-                WebDDListFun.SetItems(DDLTeamName, BasicDataDT.GetTeamDT(Nothing, strDefTeamNo, Nothing, Nothing, Nothing, Nothing), Nothing, Nothing, False, False)
+                WebDDListFun.SetItems(DDLTeamName, BasicDataDT.GetTeamDT(Nothing, strDefTeamNo, Nothing, Nothing, Nothing, Nothing), "......", Nothing, False, False)
                 WebDDListFun.SetItems(DDLBgtDep, BasicDataDT.GetDepDT(Nothing, strDefDepCode, Nothing, strBgtMonthDateStop, 0, False, Nothing, Nothing), Nothing, Nothing, False, True)
             End If
             WebDDListFun.SetItems(DDLWorkDep, BasicDataDT.GetDepDT(Nothing, Nothing, Nothing, strBgtMonthDateStop, 0, False, Nothing, Nothing), "......", Nothing, False, True)
@@ -262,6 +262,7 @@ Partial Public Class FrmRptBgtMonth
 
     End Sub
     Protected Sub DDLBgtDep_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles DDLBgtDep.SelectedIndexChanged
+        Call LoadBizData()
         Call LoadPlanData()
     End Sub
     Protected Sub DDLPlan_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles DDLPlan.SelectedIndexChanged
@@ -285,7 +286,7 @@ Partial Public Class FrmRptBgtMonth
             "     From  bgtBudget B  " & vbCrLf & _
             "     Where B.bgtYear = " & parAcmYear
             If parBgtDepCode <> Nothing Then strSqlA &= " And (IsNull(bgtDepCode,'') ='' Or IsNull(bgtDepCode,'')= @parBgtDepCode) "
-            If parWorkDepCode <> Nothing Then strSqlA &= " And (IsNull(bgtDepCode,'') ='' Or IsNull(bgtDepCode,'')= @parWorkDepCode) "
+            If parWorkDepCode <> Nothing Then strSqlA &= " And (IsNull(bgtWorkUnitNo,'') ='' Or IsNull(bgtWorkUnitNo,'')= @parWorkDepCode) "
             If parTeamCode <> Nothing Then strSqlA &= " And B.bgtTeaCode=@parTeamCode"
             If parBgtSourCode <> Nothing Then strSqlA &= " And B.bgtBgtSourceCode=@parBgtSourCode"
             If parAccKind <> Nothing Then strSqlA &= " And B.bgtAccKind=@parAccKind"

@@ -24,7 +24,7 @@ Public Class FrmRptCase01
         strAcmWordNum = Request.QueryString("AcmWordNum")
         intPage1Qty = Val(Request.QueryString("page1qty"))
         intPage2Qty = Val(Request.QueryString("page2qty"))
-        strRptStyle = Request.QueryString("rptstyle")
+        strRptStyle = If(Request.QueryString("rptstyle"), strRptStyle)
         ActCDCCase01()
     End Sub
 

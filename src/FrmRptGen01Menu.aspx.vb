@@ -37,7 +37,7 @@ Public Class FrmRptGen01Menu
             strSql &= "  And IsNull(P.acpPassFlag,'0')='" & Replace(DDLAcpPassFlag.SelectedValue, "'", "''") & "' " & vbCrLf
         End If
         If (Trim(TBAcmMemo.Text) <> "") Then
-            strSql &= " And  P.acpMemo Like '%" & Replace(TBAcmMemo.Text, "'", "''") & "' "
+            strSql &= " And  P.acpMemo Like '%" & Replace(TBAcmMemo.Text, "'", "''") & "%' "
         End If
         strSql &= " Union "
         strSql &= " Select " & vbCrLf & " Distinct M.acmYear, M.acmWordNum, BD.dptName As BgtDepName, P.acpMoney, P.acpMemo, P.acpPayNo, P.acpPayYear, P.acmNo1, 1 As OrderFlag   "
@@ -78,16 +78,12 @@ Public Class FrmRptGen01Menu
     End Function
 
     Private Sub GridView1_RowDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewRowEventArgs) Handles GridView1.RowDataBound
-        Dim intRowIdx As Integer
         Dim CBdgSelect As CheckBox
-        With Me.GridView1
-            For intRowIdx = 0 To .Rows.Count - 1
-                If .Rows(intRowIdx).Cells(1).Text = strAcmWordNum And .Rows(intRowIdx).Cells(3).Text = intAcpPayNo Then
-                    CBdgSelect = DirectCast(.Rows(intRowIdx).FindControl("CBdgSelect"), CheckBox)
-                    CBdgSelect.Checked = True
-                    Exit For
-                End If
-            Next
+        With e.Row
+            If .RowType = DataControlRowType.DataRow AndAlso .Cells(1).Text = strAcmWordNum AndAlso .Cells(3).Text = intAcpPayNo Then
+                CBdgSelect = DirectCast(.FindControl("CBdgSelect"), CheckBox)
+                CBdgSelect.Checked = True
+            End If
         End With
     End Sub
 

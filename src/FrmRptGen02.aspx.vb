@@ -21,6 +21,7 @@ Public Class FrmRptGen02
             strAcmWordNum = strMainCodes(5)
         Else
             Call Show("無資料可列印")
+            Exit Sub
         End If
 
         Dim objDT As DataTable

@@ -41,7 +41,7 @@ Public Class FrmRptProd01
         intPage1Qty = Val(Request.QueryString("page1qty") & "")
         intPage2Qty = Val(Request.QueryString("page2qty") & "")
 
-        strRptStyle = Request.QueryString("rptstyle")
+        strRptStyle = If(Request.QueryString("rptstyle"), strRptStyle)
         ' Any payment number above zero selects the payment report; otherwise the voucher report
         ' runs.
         If intAcpPayNo > 0 OrElse intAcpPayNo1 > 0 Then

@@ -69,6 +69,21 @@ Public Class BgtMonthTests
     End Sub
 
     <Fact>
+    Public Sub WorkUnitFilterReadsTheWorkUnitAndOwnUnitModeStartsWithAllTeams()
+        Exec("Delete From codTeam Where teaCode='2'")
+        Insert("codTeam", "teaCode, teaName", "2", "特別公務")
+        Dim cols As String = "bgtYear, bgtNo, bgtDate, bgtOutlayYear, bgtPlanCode, bgtOutlayCode, bgtDepCode, bgtWorkUnitNo, bgtTeaCode, bgtMoney"
+        Insert("bgtBudget", cols, Y, 3, New Date(2018, 1, 5), Y, "P01", "O1", "A01", "C01", "2", 300)
+        Insert("bgtBudget", cols, Y, 4, New Date(2018, 1, 5), Y, "P01", "O1", "B01", "B01", "2", 100)
+        Dim rows = Page().Post("BtnList", New Dictionary(Of String, String) From {{"DDLWorkDep", "C01"}}).Table("DataGrid1")
+        Assert.Equal({"A01會計室 300", "P01本年計畫 300", "O1本年用途 300", "C01資訊中心 600", "P01本年計畫 600", "O1本年用途 600", "總計 900"}, rows.Skip(1).Select(Function(r) r(0) & " " & r(2)))
+
+        Dim s As Site = Page("T01C")
+        Assert.Equal({"", "1", "2"}, s.Options("DDLTeamName").Select(Function(o) o.Value))
+        Assert.Equal("1,300", s.Post("BtnList").Table("DataGrid1").Last()(2))
+    End Sub
+
+    <Fact>
     Public Sub PlanChoiceRefillsTheOutlays()
         Insert("bgtBudget", "bgtYear, bgtNo, bgtOutlayYear, bgtPlanCode, bgtOutlayCode, bgtDepCode", Y, 3, Y - 1, "P02", "O2", "B01")
         Dim s As Site = Page()

@@ -23,11 +23,11 @@ Public Class Gen01MenuTests
         Return String.Join("|", s.Table("GridView1").Skip(1).Select(Function(r) r(1)))
     End Function
 
-    ''' <summary>Ticks the rows of those word numbers.</summary>
+    ''' <summary>Ticks the rows of those word numbers and unticks the others.</summary>
     Private Shared Function Ticked(s As Site, ParamArray words() As String) As Dictionary(Of String, String)
         Dim fields As New Dictionary(Of String, String) From {{"CBFormat", "on"}}
-        For Each m As Match In Regex.Matches(s.Html, "name=""(GridView1\$\w+\$CBdgSelect)"" /></td><td>([^<]*)</td>")
-            If words.Contains(m.Groups(2).Value) Then fields(m.Groups(1).Value) = "on"
+        For Each m As Match In Regex.Matches(s.Html, "name=""(GridView1\$\w+\$CBdgSelect)""[^>]*/></td><td>([^<]*)</td>")
+            fields(m.Groups(1).Value) = If(words.Contains(m.Groups(2).Value), "on", Nothing)
         Next
         Return fields
     End Function
@@ -39,6 +39,7 @@ Public Class Gen01MenuTests
         Assert.Equal({"W104-1", "W104-2", "W104-3"}, Words(s).Split("|").OrderBy(Function(w) w))
         Assert.Equal("W104-3|W104-1", Words(Listed("Gen01", fields:=New Dictionary(Of String, String) From {{"DDLAcpPassFlag", "1"}})))
         Assert.Equal("W104-3|W104-2", Words(Listed("Gen01", fields:=New Dictionary(Of String, String) From {{"TBAcmMemo", "乙款"}})))
+        Assert.Equal("W104-3|W104-2", Words(Listed("Gen01", fields:=New Dictionary(Of String, String) From {{"TBAcmMemo", "乙"}})))
 
         s.Post("BtnPrint", Ticked(s, "W104-1", "W104-2"))
         Assert.Equal("Gen01.xls", s.FileName)

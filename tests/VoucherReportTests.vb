@@ -50,6 +50,7 @@ Public Class VoucherReportTests
         Assert.Equal("Case01.xls", s.FileName)
         Assert.Equal({"", "總務處", "購置", "P02", "O1", "30", "400"}, s.Sheet()(3))
         Assert.Equal(3, Report("FrmRptCase01", "rptstyle=0&rptflag=Case01.xls").Table().Count)
+        Assert.Equal(3, Report("FrmRptCase01", "rptflag=Case01.xls").Table().Count)
     End Sub
 
     <Fact>
@@ -65,5 +66,9 @@ Public Class VoucherReportTests
         s = Report("FrmRptProd01", $"acppayyear={Y}&acppayno=1&acppayno1=0&rptstyle=0&rptflag=Prod01.xls")
         Assert.Null(s.FileName)
         Assert.Equal("滑鼠", s.Table()(1)(3))
+
+        s = Report("FrmRptProd01", "acppayyear=0&acppayno=0&rptflag=Prod01.xls")
+        Assert.Null(s.FileName)
+        Assert.Equal("筆電", s.Table()(1)(2))
     End Sub
 End Class
