@@ -86,7 +86,7 @@ Partial Class FrmRptAdm01
     Protected Sub BtnPrint_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnPrint.Click
         Dim dtb As DataTable
 
-        dtb = GetSatatusDT()
+        dtb = GetStatusDT()
         ExcelHelper.ShowExcelObj.ShowExcel(dtb, "Report30.xls", , CBExcel.Checked)
 
     End Sub
@@ -94,12 +94,12 @@ Partial Class FrmRptAdm01
     Protected Sub BtnList_Click(ByVal sender As Object, ByVal e As EventArgs) Handles BtnList.Click
         Dim dtb As DataTable
 
-        dtb = GetSatatusDT()
+        dtb = GetStatusDT()
         DataGrid1.DataSource = dtb
         DataGrid1.DataBind()
     End Sub
 
-    Private Function GetSatatusDT() As DataTable
+    Private Function GetStatusDT() As DataTable
         Dim dtb As DataTable, strSubSQL As String, aryStr() As String
         strSubSQL = ""
         If DDLPlan.SelectedValue = "A" Then
@@ -142,7 +142,7 @@ Partial Class FrmRptAdm01
         Else
             WebDDListFun.SetItems(DDLPlan, BaseCodeDT.GetDepPlanDT(, intDefYear, DDLBgtDep.SelectedValue, , strBDate, , ":", , 2), "......")
         End If
-        GetProviesPlan()
+        GetPreviousPlan()
     End Sub
     '工作計畫代碼
     Private Sub LoadOulData()
@@ -164,7 +164,7 @@ Partial Class FrmRptAdm01
         Call LoadPreviousOul()
     End Sub
 
-    Private Sub GetProviesPlan()
+    Private Sub GetPreviousPlan()
 
         Dim dtb As DataTable
         Dim deLItem As ListItem

@@ -1066,13 +1066,13 @@ Partial Public Class FrmRptBgtMonth
     End Function
 
     Protected Sub BtnList_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles BtnList.Click
-        DataGrid1.DataSource = GetGetBgtDT()
+        DataGrid1.DataSource = GetBgtDT()
         DataGrid1.DataBind()
     End Sub
-    Private Function GetGetBgtDT(Optional ByVal parDataType As String = "1") As DataTable
+    Private Function GetBgtDT(Optional ByVal parDataType As String = "1") As DataTable
         Dim sqlCmd As New SqlCommand
         Dim LastOulYear As String
-        Dim PLanCode, OulCode As String
+        Dim PlanCode, OulCode As String
         Dim BgtKind As String = ""
         If DDLPlan.SelectedValue <> "" Then
             If DDLPlan.SelectedValue = "A" Then
@@ -1083,9 +1083,9 @@ Partial Public Class FrmRptBgtMonth
                 BgtKind = ""
                 If DDLPlan.SelectedValue.IndexOf(":") > 0 Then
                     LastOulYear = DDLPlan.SelectedValue.Split(":")(0)     '科目計畫的最後一個用途代碼 可以依此設定的用途代碼 查出在哪一會計科目
-                    PLanCode = DDLPlan.SelectedValue.Split(":")(1)
+                    PlanCode = DDLPlan.SelectedValue.Split(":")(1)
                 Else
-                    PLanCode = DDLPlan.SelectedValue
+                    PlanCode = DDLPlan.SelectedValue
                 End If
             End If
         End If
@@ -1117,7 +1117,7 @@ Partial Public Class FrmRptBgtMonth
                 If DDLWorkDep.SelectedValue <> Nothing Then .Add(New SqlParameter("@parWorkDepCode", DDLWorkDep.SelectedValue))
 
                 If DDLPassFlag.SelectedValue <> Nothing Then .Add(New SqlParameter("@parPassFlag", DDLPassFlag.SelectedValue))
-                If PLanCode <> Nothing Then .Add(New SqlParameter("@parPlanCode", PLanCode & "%"))
+                If PlanCode <> Nothing Then .Add(New SqlParameter("@parPlanCode", PlanCode & "%"))
                 If OulCode <> Nothing Then .Add(New SqlParameter("@parOulCode", OulCode & "%"))
                 If DDLBgtKindSet.SelectedValue <> Nothing Then .Add(New SqlParameter("@parBgtKindSet", DDLBgtKindSet.SelectedValue))
 
@@ -1126,7 +1126,7 @@ Partial Public Class FrmRptBgtMonth
                 If DDLBizName.SelectedValue <> Nothing Then .Add(New SqlParameter("@parBizCode", DDLBizName.SelectedValue))
             End With
             sqlCmd.CommandText = GetBgtMonthSqlV1("預版計用", intDefYear, BeginDate, EndDate, DDLTeamName.SelectedValue, DDLBgtSource.SelectedValue, DDLAccKind.SelectedValue,
-                                                DDLBgtDep.SelectedValue, DDLWorkDep.SelectedValue, DDLBizName.SelectedValue, LastOulYear, PLanCode, OulCode, Nothing, Nothing, DDLPassFlag.SelectedValue,
+                                                DDLBgtDep.SelectedValue, DDLWorkDep.SelectedValue, DDLBizName.SelectedValue, LastOulYear, PlanCode, OulCode, Nothing, Nothing, DDLPassFlag.SelectedValue,
                                                 BgtKind, DDLBgtKindSet.SelectedValue, Nothing, Nothing)
             sqlCmd.CommandType = CommandType.Text
         End With
@@ -1192,9 +1192,9 @@ Partial Public Class FrmRptBgtMonth
         Dim RptDataT As DataTable
         Select Case Val(strRptStyle)
             Case 2
-                RptDataT = GetGetBgtDT(2)
+                RptDataT = GetBgtDT(2)
             Case Else
-                RptDataT = GetGetBgtDT(1)
+                RptDataT = GetBgtDT(1)
         End Select
 
         ExcelHelper.ShowExcelObj.ShowExcel(RptDataT, "Bgt01.xls", Nothing, CBExcel.Checked, Nothing, True, Nothing, 1, 0, "1", Nothing, Nothing)

@@ -35,7 +35,7 @@ Public Class FrmRptGen01
     Dim strBgtDepCode As String
     Dim strWorkDepCode As String
     Dim strDefUserNo As String
-    Dim strDriectPrintFlag As String
+    Dim strDirectPrintFlag As String
     Dim strVisaStage As String
     Dim strPrintAddVisaFlag As String = "0"
     Dim intAcmNo As Integer = 0
@@ -58,7 +58,7 @@ Public Class FrmRptGen01
         intAcpPayNo1 = Request.QueryString("AcpPayNo1") '付款傳票編號
         strAcmKidNum = If(Request.QueryString("acmkidNum"), "") '收支類別
         strAcmWordNum = If(Request.QueryString("acmWordNum"), "")
-        strDriectPrintFlag = Request.QueryString("directprint")
+        strDirectPrintFlag = Request.QueryString("directprint")
         strVisaStage = If(Request.QueryString("VisaStage"), "")
         strPrintAddVisaFlag = Val(Request.QueryString("printAddvisa")) '列印持續憑證
 

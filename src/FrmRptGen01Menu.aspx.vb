@@ -88,7 +88,7 @@ Public Class FrmRptGen01Menu
     End Sub
 
     Private Sub GridView1_Sorting(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewSortEventArgs) Handles GridView1.Sorting
-        Dim intRowIdx As Integer
+        Dim intColIdx As Integer
         Dim strOrderTxt, strOrderPic As String
         If TBOrderTxt.Value = "" Then
             '空值
@@ -114,12 +114,12 @@ Public Class FrmRptGen01Menu
             End If
         End If
         With Me.GridView1
-            For intRowIdx = 0 To .Columns.Count - 1
-                .Columns(intRowIdx).HeaderText = Replace(.Columns(intRowIdx).HeaderText, "▼", "")
-                .Columns(intRowIdx).HeaderText = Replace(.Columns(intRowIdx).HeaderText, "▲", "")
+            For intColIdx = 0 To .Columns.Count - 1
+                .Columns(intColIdx).HeaderText = Replace(.Columns(intColIdx).HeaderText, "▼", "")
+                .Columns(intColIdx).HeaderText = Replace(.Columns(intColIdx).HeaderText, "▲", "")
                 '排序的欄位
-                If .Columns(intRowIdx).SortExpression = e.SortExpression Then
-                    .Columns(intRowIdx).HeaderText &= strOrderPic
+                If .Columns(intColIdx).SortExpression = e.SortExpression Then
+                    .Columns(intColIdx).HeaderText &= strOrderPic
                 End If
             Next
         End With
