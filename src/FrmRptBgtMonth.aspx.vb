@@ -322,7 +322,7 @@ Partial Public Class FrmRptBgtMonth
             If parBgtSourCode <> Nothing Then strSqlB &= " And V.acvBgtSourceCode=@parBgtSourCode"
             If parAccKind <> Nothing Then strSqlB &= " And V.acvAccKind=@parAccKind"
             If parBizCode <> Nothing Then strSqlB &= " And V.acvBizCode =@parBizCode"
-            If parOulYear > 0 Then strSqlB &= " And V.acvOutalyYear =" & parOulYear
+            If parOulYear > 0 Then strSqlB &= " And V.acvOutlayYear =" & parOulYear
             If parPlanCode <> Nothing Then strSqlB &= " And IsNull(V.acvPlanCode,'') Like @parPlanCode"
             If parOulCode <> Nothing Then strSqlB &= " And IsNull(V.acvOutlayCode,'') Like @parOulCode"
             If parPassFlag <> Nothing Then strSqlB &= " And IsNull(V.acmPassFlag,'0') = @parPassFlag"
@@ -681,7 +681,7 @@ Partial Public Class FrmRptBgtMonth
      "       Left Join ( " & vbCrLf & _
      "                Select codCodeVer, plnAliasNo, plnPlanCode, plnPlanName , plnLevel From codPlanCode  " & vbCrLf & _
      "                   Union  " & vbCrLf & _
-     "                Select Null As codCodeVer, ''As plnAliasNo,  '' As plnPlanCode, '' As plnPlanName , 0 As plnLeve  " & vbCrLf & _
+     "                Select Null As codCodeVer, ''As plnAliasNo,  '' As plnPlanCode, '' As plnPlanName , 0 As plnLevel  " & vbCrLf & _
      "                 )  " & vbCrLf & _
      "                CP ON  NullIF(EV.acvPlanCode,'') Like CP.plnPlanCode+'%' AND IsNull(CP.codCodeVer, EV.acvOutlayYear  ) =EV.acvOutlayYear   And BD.dptCode = EV.acmBgtUnitNo  " & vbCrLf & _
      "       Left Join (  " & vbCrLf & _
@@ -1047,7 +1047,7 @@ Partial Public Class FrmRptBgtMonth
      "       Left Join ( " & vbCrLf & _
      "                Select codCodeVer, plnPlanCode, plnPlanName , plnLevel From codPlanCode  " & vbCrLf & _
      "                   Union  " & vbCrLf & _
-     "                Select Null As codCodeVer, '' As plnPlanCode, '' As plnPlanName , 0 As plnLeve  " & vbCrLf & _
+     "                Select Null As codCodeVer, '' As plnPlanCode, '' As plnPlanName , 0 As plnLevel  " & vbCrLf & _
      "                 )  " & vbCrLf & _
      "                CP ON  NullIF(EV.acvPlanCode,'') Like CP.plnPlanCode+'%' AND IsNull(CP.codCodeVer, EV.acvOutlayYear  ) =EV.acvOutlayYear   And BD.dptCode = EV.acmBgtUnitNo  " & vbCrLf & _
      "       Left Join (  " & vbCrLf & _
