@@ -84,23 +84,17 @@ Partial Class FrmRptAdm01
     End Sub
 
     Protected Sub BtnPrint_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnPrint.Click
-        Dim dtb As DataTable
-
-        dtb = GetStatusDT()
-        ExcelHelper.ShowExcelObj.ShowExcel(dtb, "Report30.xls", , CBExcel.Checked)
+        ExcelHelper.ShowExcelObj.ShowExcel(GetStatusDT(), "Report30.xls", , CBExcel.Checked)
 
     End Sub
 
     Protected Sub BtnList_Click(ByVal sender As Object, ByVal e As EventArgs) Handles BtnList.Click
-        Dim dtb As DataTable
-
-        dtb = GetStatusDT()
-        DataGrid1.DataSource = dtb
+        DataGrid1.DataSource = GetStatusDT()
         DataGrid1.DataBind()
     End Sub
 
     Private Function GetStatusDT() As DataTable
-        Dim dtb As DataTable, strSubSQL As String, aryStr() As String
+        Dim strSubSQL As String, aryStr() As String
         strSubSQL = ""
         If DDLPlan.SelectedValue = "A" Then
             strSubSQL = " And IsNull(M.acmBgtKind, '0') ='0' "
@@ -114,9 +108,7 @@ Partial Class FrmRptAdm01
                 strSubSQL = " And V.acvPlanCode Like '" & Server.HtmlEncode(DDLPlan.SelectedValue) & "%'"
             End If
         End If
-        dtb = ReportAdminDT.GetActStatusDT(intDefYear, 0, -1, , , TBAcmWordNum.Text, DDLAccKind.SelectedValue, DDLBgtSource.SelectedValue, DDLBgtDep.SelectedValue, DDLWorkDep.SelectedValue, , , DDLOul.SelectedValue, DDLPayKind.SelectedValue, TBStaff.Text, DDLFinalStatus.SelectedValue, , , , , strSubSQL)
-
-        Return dtb
+        Return ReportAdminDT.GetActStatusDT(intDefYear, 0, -1, , , TBAcmWordNum.Text, DDLAccKind.SelectedValue, DDLBgtSource.SelectedValue, DDLBgtDep.SelectedValue, DDLWorkDep.SelectedValue, , , DDLOul.SelectedValue, DDLPayKind.SelectedValue, TBStaff.Text, DDLFinalStatus.SelectedValue, , , , , strSubSQL)
     End Function
 
     '計畫代碼，動態更新
@@ -132,10 +124,10 @@ Partial Class FrmRptAdm01
     '載入計畫代碼
     Private Sub LoadPlanData()
         Dim strBDate As String
-        If CInt(intDefYear + 1911) = DateTime.Today.Year Then
-            strBDate = CInt(intDefYear + 1911) & "/" & DateTime.Today.Month & "/" & DateTime.Today.Day
+        If intDefYear + 1911 = DateTime.Today.Year Then
+            strBDate = intDefYear + 1911 & "/" & DateTime.Today.Month & "/" & DateTime.Today.Day
         Else
-            strBDate = CInt(intDefYear + 1911) & "/12/31"
+            strBDate = intDefYear + 1911 & "/12/31"
         End If
         If strModFlag = "2" Then '其他單位
             WebDDListFun.SetItems(DDLPlan, BaseCodeDT.GetDepPlanDT(, intDefYear, , , strBDate, , ":", , 2), "......")
@@ -148,10 +140,10 @@ Partial Class FrmRptAdm01
     Private Sub LoadOulData()
         Dim strBDate As String
         Dim aryOul() As String, strV As String, stroul As String
-        If CInt(intDefYear + 1911) = DateTime.Today.Year Then
-            strBDate = CInt(intDefYear + 1911) & "/" & DateTime.Today.Month & "/" & DateTime.Today.Day
+        If intDefYear + 1911 = DateTime.Today.Year Then
+            strBDate = intDefYear + 1911 & "/" & DateTime.Today.Month & "/" & DateTime.Today.Day
         Else
-            strBDate = CInt(intDefYear + 1911) & "/12/31"
+            strBDate = intDefYear + 1911 & "/12/31"
         End If
         aryOul = Server.HtmlEncode(DDLPlan.SelectedValue).Split(":")
 

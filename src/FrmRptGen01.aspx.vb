@@ -64,7 +64,7 @@ Public Class FrmRptGen01
 
         If intAcpPayYear = 0 Then intAcpPayYear = intAcmYear
 
-        DB.ActReports.DAT.CDC.PrintExcel(strRptFlag, intAcmYear, IIf(Val(intAcmNoPrv) = 0, intAcmNo, intAcmNoPrv), intAcmNo1,
+        DB.ActReports.DAT.CDC.PrintExcel(strRptFlag, intAcmYear, IIf(intAcmNoPrv = 0, intAcmNo, intAcmNoPrv), intAcmNo1,
                    -1, intAcpPayYear, intAcpPayNo, intAcpPayNo1, Nothing, strAcmWordNum, -1, Nothing, Nothing, Nothing, 0, 0, 2, Nothing, Nothing, Nothing, "2", strVisaStage, strPrintAddVisaFlag)
 
     End Sub
@@ -73,9 +73,7 @@ Public Class FrmRptGen01
     Function SetBookPlanCodeName(ByVal DetailDT As DataTable, Optional ByVal PK_Year As Int32 = 0) '列印書類-一級計畫
         Dim i As Int32
         Dim dsCode As DataSet = New DataSet()
-        Dim tblCode As DataTableCollection = dsCode.Tables
-        tblCode.Add(GetDbTable("SELECT plnPlanCode as Code, plnPlanName FROM codPlanCode WHERE codCodeVer=" & PK_Year & " ORDER BY 1", Nothing, Nothing, Nothing, -1))
-        Dim obj1 As Double = 0
+        dsCode.Tables.Add(GetDbTable("SELECT plnPlanCode as Code, plnPlanName FROM codPlanCode WHERE codCodeVer=" & PK_Year & " ORDER BY 1", Nothing, Nothing, Nothing, -1))
         For i = 0 To DetailDT.Rows.Count - 1
             DetailDT.Rows(i)("PrintPlanName") = setLevel(GetNameRanks(GetNameRowsAry(dsCode, "|", DetailDT.Rows(i)("PrintPlanName") & ""), "3~4", "－", Nothing), "－") '實際內容
         Next
@@ -86,9 +84,7 @@ Public Class FrmRptGen01
     Function SetBookOutlayCodeName(ByVal DetailDT As DataTable, Optional ByVal PK_Year As Int32 = 0) '列印書類-二級計畫
         Dim i As Int32
         Dim dsCode As DataSet = New DataSet()
-        Dim tblCode As DataTableCollection = dsCode.Tables
-        tblCode.Add(GetDbTable("SELECT oulOutlayCode as Code, oulOutlayName FROM codOutlayCode WHERE codCodeVer=" & PK_Year & " ORDER BY 1", Nothing, Nothing, Nothing, -1))
-        Dim obj1 As Double = 0
+        dsCode.Tables.Add(GetDbTable("SELECT oulOutlayCode as Code, oulOutlayName FROM codOutlayCode WHERE codCodeVer=" & PK_Year & " ORDER BY 1", Nothing, Nothing, Nothing, -1))
         For i = 0 To DetailDT.Rows.Count - 1
             DetailDT.Rows(i)("PrintOutlayName") = setLevel(GetNameRanks(GetNameRowsAry(dsCode, "|", DetailDT.Rows(i)("PrintOutlayName") & ""), "1~3", "－", Nothing), "－") '實際內容
         Next

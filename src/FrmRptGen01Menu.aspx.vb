@@ -45,8 +45,7 @@ Public Class FrmRptGen01Menu
         strOrderBy = If(parOrderTxt, "OrderFlag Desc")
         strSql &= " ) DS Order By " & strOrderBy & " "
 
-        Dim objDT As DataTable = GetDbTable(strSql)
-        Return objDT
+        Return GetDbTable(strSql)
 
     End Function
 
@@ -70,7 +69,7 @@ Public Class FrmRptGen01Menu
                     If strWordNums.ToString <> "" Then
                         strWordNums.Append(", ")
                     End If
-                    strWordNums.Append(DirectCast(.Rows(intRowIdx).Cells(1).Text, String))
+                    strWordNums.Append(.Rows(intRowIdx).Cells(1).Text)
                 End If
             Next
         End With

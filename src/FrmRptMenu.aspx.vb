@@ -89,7 +89,7 @@ Partial Public Class FrmRptMenu
                  "                        And IsNull(IsNull(M.acmTopWordNum, M.acmSourWordNum), M.acmWordNum)='" & Replace(strAcmWordNum, "'", "''") & "'" & vbCrLf & _
                  "               )"
         Dim cnt As Integer = MsDbFun.GetDbVal(strSQL, Nothing, Nothing, Nothing, -1)
-        Return Val(cnt)
+        Return cnt
     End Function
 
     Private Sub ChkAcmWordNum()
@@ -125,8 +125,7 @@ Partial Public Class FrmRptMenu
                  "               Left Join actMainDoc MD On M.acmYear=MD.acmYear And M.acmNo=MD.acmNo And IsNull(MD.acmNo1,0)=0 " & vbCrLf & _
                  "                               Where M.acmYear =" & intDefYear & " And M.acmWordNum='" & Replace(strAcmWordNum, "'", "''") & "'"
         Dim dt As DataTable = MsDbFun.GetDbTable(strSQL, Nothing, Nothing, Nothing, -1)
-        Dim dt1 As DataTable = CreateRptDT(dt)
-        Return dt1
+        Return CreateRptDT(dt)
     End Function
 
     Private Function GetM1StageDT() As DataTable
@@ -143,8 +142,7 @@ Partial Public Class FrmRptMenu
                  "                   And IsNull(IsNull(M.acmTopWordNum, M.acmSourWordNum),M.acmWordNum)='" & Replace(strAcmWordNum, "'", "''") & "'" & vbCrLf & _
                  "                   And M1.acmNo1=" & intAcmNo1
         Dim dt As DataTable = MsDbFun.GetDbTable(strSQL, Nothing, Nothing, Nothing, -1)
-        Dim dt1 As DataTable = CreateRptDT(dt)
-        Return dt1
+        Return CreateRptDT(dt)
     End Function
 
     Private Function GetPStageDT() As DataTable
@@ -166,8 +164,7 @@ Partial Public Class FrmRptMenu
                  "       Where P.acmYear =" & intDefYear & " And acmWordNum='" & Replace(strAcmWordNum, "'", "''") & "' " & vbCrLf & _
                  "               And P.acpPayYear=" & intAcpPayYear & " And P.acpPayNo=" & intAcpPayNo
         Dim dt As DataTable = MsDbFun.GetDbTable(strSQL, Nothing, Nothing, Nothing, -1)
-        Dim dt1 As DataTable = CreateRptDT(dt)
-        Return dt1
+        Return CreateRptDT(dt)
     End Function
 
     Private Function GetP1StageDT() As DataTable
@@ -192,8 +189,7 @@ Partial Public Class FrmRptMenu
                  "               And P1.acpPayYear=" & intAcpPayYear & " And P1.acpPayNo=" & intAcpPayNo & vbCrLf & _
                  "               And P1.acpPayNo1=" & intAcpPayNo1
         Dim dt As DataTable = MsDbFun.GetDbTable(strSQL, Nothing, Nothing, Nothing, -1)
-        Dim dt1 As DataTable = CreateRptDT(dt)
-        Return dt1
+        Return CreateRptDT(dt)
     End Function
 
 
