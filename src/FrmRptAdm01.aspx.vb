@@ -159,7 +159,7 @@ Partial Class FrmRptAdm01
     Private Sub GetPreviousPlan()
 
         Dim dtb As DataTable
-        Dim deLItem As ListItem
+        Dim li As ListItem
         '最近年度計畫代碼
         If strModFlag = "2" Then '其他單位
             dtb = MsDbFun.GetDbTable(GetLastPlanCodeSQL(, , , , , , , , , , 2))
@@ -170,15 +170,15 @@ Partial Class FrmRptAdm01
         For i = 0 To dtb.Rows.Count - 1
             WebDDListFun.AddItem(DDLPlan.Items, dtb.Rows(i)(0), dtb.Rows(i)(1))
         Next
-        deLItem = New ListItem
-        deLItem.Value = "A"
-        deLItem.Text = "全部(本年度)"
+        li = New ListItem
+        li.Value = "A"
+        li.Text = "全部(本年度)"
 
-        DDLPlan.Items.Insert(1, deLItem)
-        deLItem = New ListItem
-        deLItem.Value = "B"
-        deLItem.Text = "全部(以前年度)"
-        DDLPlan.Items.Insert(2, deLItem)
+        DDLPlan.Items.Insert(1, li)
+        li = New ListItem
+        li.Value = "B"
+        li.Text = "全部(以前年度)"
+        DDLPlan.Items.Insert(2, li)
 
     End Sub
 
