@@ -88,8 +88,7 @@ Partial Public Class FrmRptMenu
                  "               Select acmNo From actMain M Where M.acmYear=M1.acmYear " & vbCrLf & _
                  "                        And IsNull(IsNull(M.acmTopWordNum, M.acmSourWordNum), M.acmWordNum)='" & Replace(strAcmWordNum, "'", "''") & "'" & vbCrLf & _
                  "               )"
-        Dim cnt As Integer = MsDbFun.GetDbVal(strSQL, Nothing, Nothing, Nothing, -1)
-        Return cnt
+        Return MsDbFun.GetDbVal(strSQL, Nothing, Nothing, Nothing, -1)
     End Function
 
     Private Sub ChkAcmWordNum()
